@@ -1,0 +1,17 @@
+Imports Google.Apis.Download
+Imports Google.Apis.Drive.v3
+Imports Google.Apis.Drive.v3.Data
+
+Class InformacionArchivo
+    ''' <summary>
+    ''' Fetches the file's metadata by id, not its content, using the default field set.
+    ''' </summary>
+    Public Shared Async Function ObtenerArchivoAsync(fileId As String) As Task(Of File)
+        Dim ds As DriveService = Await ServiceManager.Instancia.GetDriveService()
+
+        Dim getRequest = ds.Files.Get(fileId)
+        Dim archivo As File = getRequest.Execute()
+
+        Return archivo
+    End Function
+End Class
