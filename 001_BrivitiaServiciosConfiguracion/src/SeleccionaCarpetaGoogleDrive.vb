@@ -14,11 +14,11 @@ Public Class SeleccionaCarpetaGoogleDrive
     ''' <summary>
     ''' If loading fails, a message is shown and the dialog stays open.
     ''' </summary>
-    Protected Overrides Sub OnLoad(e As System.EventArgs)
+    Protected Overrides Async Sub OnLoad(e As System.EventArgs)
         MyBase.OnLoad(e)
 
         Try
-            CargarCarpetas()
+            Await CargarCarpetas()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -44,7 +44,7 @@ Public Class SeleccionaCarpetaGoogleDrive
         InitializeComponent()
 
     End Sub
-    Private Sub CargarCarpetas()
+    Private Async Function CargarCarpetas() As Task
 
         Me.TableLayoutPanel1.Enabled = False
         Dim directoryItems As List(Of Tuple(Of String, String))
@@ -52,25 +52,25 @@ Public Class SeleccionaCarpetaGoogleDrive
         Dim gDriveManager = New GDriveManager
 
 
-        ' Result blocks until the listing finishes. The name must match exactly.
-        directoryItems = (From x In gDriveManager.ListaDirectoriosEnRootEntidad().Result Where x.Item2 = "Sinergia Backup").ToList()
+        ' The name must match exactly.
+        directoryItems = (From x In Await gDriveManager.ListaDirectoriosEnRootEntidad() Where x.Item2 = "Sinergia Backup").ToList()
 
         ' The backup folder is created under the drive root.
         If directoryItems.Count = 0 Then
-            gDriveManager.crearCarpeta("Sinergia Backup", "root")
+            Await gDriveManager.crearCarpeta("Sinergia Backup", "root")
         End If
 
         If Not directoryItems Is Nothing AndAlso directoryItems.Count > 0 Then
             ' If several folders share the name, only the first match is listed.
-            Me.DataGridView1.DataSource = (From x In gDriveManager.ListaDirectoriosEntidad(directoryItems(0).Item1).Result Order By x.Item2).ToList
+            Me.DataGridView1.DataSource = (From x In Await gDriveManager.ListaDirectoriosEntidad(directoryItems(0).Item1) Order By x.Item2).ToList
         End If
 
         Me.TableLayoutPanel1.Enabled = True
 
 
-    End Sub
+    End Function
 
-    Private Sub btnNuevaCarpeta_Click(sender As System.Object, e As System.EventArgs) Handles btnNuevaCarpeta.Click
+    Private Async Sub btnNuevaCarpeta_Click(sender As System.Object, e As System.EventArgs) Handles btnNuevaCarpeta.Click
         Try
             If Not String.IsNullOrWhiteSpace(Me.txtNombreNuevaCarpeta.Text) Then
 
@@ -80,11 +80,11 @@ Public Class SeleccionaCarpetaGoogleDrive
                 Dim gDriveManager As GDriveManager = New GDriveManager
 
 
-                directoryItems = (From x In gDriveManager.ListaDirectoriosEnRootEntidad().Result Where x.Item2 = "Sinergia Backup").ToList()
+                directoryItems = (From x In Await gDriveManager.ListaDirectoriosEnRootEntidad() Where x.Item2 = "Sinergia Backup").ToList()
 
                 If directoryItems.Count > 0 Then
-                    gDriveManager.crearCarpeta(Me.txtNombreNuevaCarpeta.Text, directoryItems(0).Item1)
-                    CargarCarpetas()
+                    Await gDriveManager.crearCarpeta(Me.txtNombreNuevaCarpeta.Text, directoryItems(0).Item1)
+                    Await CargarCarpetas()
                 End If
             End If
 

@@ -102,16 +102,17 @@ Public Class DataAccess
 
     End Function
     ''' <summary>
-    ''' Runs the text with ExecuteNonQuery. Unlike GetDataTable, it closes the connection after
-    ''' every call, whoever opened it.
+    ''' Runs the text with ExecuteNonQuery. As GetDataTable does, it closes the connection only
+    ''' when this call opened it.
     ''' </summary>
     Public Sub Execute(ByVal sp As String)
+        Dim ClosedConnection As Boolean = False
         Try
 
 
 
             If Me.myConnection.State <> ConnectionState.Open Then
-
+                ClosedConnection = True
                 Me.myConnection.Open()
             End If
             Dim myadapter As System.Data.Common.DbDataAdapter = Me.myProvider.CreateDataAdapter
@@ -139,7 +140,7 @@ Public Class DataAccess
         Catch ex As Exception
             Throw ex
         Finally
-            Me.myConnection.Close()
+            If ClosedConnection Then Me.myConnection.Close()
 
         End Try
 

@@ -12,7 +12,6 @@ Partial Public Class GDriveManager
     ''' </summary>
     ''' <returns></returns>
     Public Async Function ObtenerResourcesRoot() As Task(Of List(Of Data.File))
-        ' This is the same query as ListaDirectorios: only folders directly under root.
         Return Await New ListaDirectorios().Listar("mimeType='application/vnd.google-apps.folder' AND 'root' in parents")
     End Function
 
@@ -49,37 +48,6 @@ Partial Public Class GDriveManager
                 idString = Await Me.crearCarpeta(nombreCarpeta, idCarpeta)
         End Select
         Return idString
-    End Function
-
-    ''' <summary>
-    ''' Crea una nueva carpeta en google drive
-    ''' </summary>
-    ''' <param name="nombreCarpeta"></param>
-    ''' <returns>Retorna el ID de la carpeta</returns>
-    Private Async Function crearCarpeta(nombreCarpeta As String, idCarpeta As String) As Task(Of String)
-        Try
-            Dim driveService = Await ServiceManager.Instancia.GetDriveService()
-            ' Crear directorio.
-            Dim PadreId As New List(Of String)() From {
-            idCarpeta
-        }
-            ' The single entry in Parents places the new folder directly under idCarpeta.
-            Dim fileMetadata = New Data.File() With {
-                .Name = nombreCarpeta,
-                .Parents = PadreId,
-                .MimeType = "application/vnd.google-apps.folder"
-            }
-
-            Dim request = driveService.Files.Create(fileMetadata)
-            ' Drive v3 returns only the requested fields, so the returned file has only Id
-            ' filled in.
-            request.Fields = "id"
-            Dim file = request.Execute()
-            Return file.Id
-
-        Catch e As Exception
-            Throw e
-        End Try
     End Function
 
     ''' <summary>
@@ -123,14 +91,6 @@ Partial Public Class GDriveManager
     End Function
 
     ''' <summary>
-    ''' Obtiene una lista de las carpetas que se encuentran en el directorio root
-    ''' </summary>
-    ''' <returns></returns>
-    Public Async Function ListaDirectorios() As Task(Of List(Of Data.File))
-        Return Await New ListaDirectorios().Listar("mimeType='application/vnd.google-apps.folder' AND 'root' in parents")
-    End Function
-
-    ''' <summary>
     ''' Obtiene una lista de todas las carpetas de Google drive.
     ''' </summary>
     ''' <returns></returns>
@@ -165,7 +125,7 @@ Partial Public Class GDriveManager
     Public Async Function GetItemDir(directorio As Data.File) As Task(Of List(Of Data.File))
         ' A missing folder falls back to the folders in root.
         If directorio Is Nothing Then
-            Return Await Me.ListaDirectorios()
+            Return Await Me.ObtenerResourcesRoot()
         End If
         ' Only subfolders of the given folder are returned, not its files.
         Return Await New ListaDirectorios().Listar($"mimeType='application/vnd.google-apps.folder' AND '{directorio.Id}' in parents")
@@ -179,7 +139,7 @@ Partial Public Class GDriveManager
     Public Async Function GetItemDir(Optional idDirectorio As String = Nothing) As Task(Of List(Of Tuple(Of String, String)))
         ' Nothing, empty and whitespace-only ids are all treated as root.
         If String.IsNullOrWhiteSpace(idDirectorio) Then
-            Return Me.ConvertToEntidad(Await Me.ListaDirectorios())
+            Return Me.ConvertToEntidad(Await Me.ObtenerResourcesRoot())
         End If
         ' As in the other overload, only subfolders are listed.
         Return Me.ConvertToEntidad(Await New ListaDirectorios().Listar($"mimeType='application/vnd.google-apps.folder' AND '{idDirectorio}' in parents"))

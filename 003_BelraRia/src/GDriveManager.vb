@@ -10,7 +10,7 @@ Imports System.Web
 ''' Every call builds a new helper, and through it a new DriveService from ServiceManager.Instancia.
 ''' Listings send a single Drive query string, and callers get back whatever that request returns.
 ''' </summary>
-Public Class GDriveManager
+Partial Public Class GDriveManager
     ''' <summary>
     ''' Obtiene los directorios
     ''' </summary>
@@ -28,7 +28,7 @@ Public Class GDriveManager
     ''' <returns></returns>
     Public Async Function PathHijo(ByVal diaSemana As String, ByVal IdPadre As String) As Task(Of String)
 
-        Dim carpetas As List(Of File) = Await New ListaDirectorios().Listar("title='" + diaSemana + "' and trashed=false and mimeType='application/vnd.google-apps.folder'")
+        Dim carpetas As List(Of File) = Await New ListaDirectorios().Listar("name='" + diaSemana + "' and trashed=false and mimeType='application/vnd.google-apps.folder'")
         ' A folder is created only when the name search finds nothing anywhere in the account.
         ' When there are matches, only the one whose first parent is IdPadre is taken.
         If Not carpetas Is Nothing AndAlso carpetas.Count > 0 Then
@@ -61,18 +61,15 @@ Public Class GDriveManager
         Return carpeta.Id
 
     End Function
-    Public Function VerificaPrevioBackUp(ByVal diaSemana As String, ByVal IdPadre As String) As String
-        Return String.Empty
-    End Function
     ''' <summary>
-    '''Borra archivo
+    ''' Retorna el ID de un respaldo ya guardado en la carpeta del dia bajo IdPadre,
+    ''' String.Empty si no existe la carpeta o no tiene archivos. No crea nada.
     ''' </summary>
-    ''' <param name="idArchivo"></param>
-    ''' <returns></returns>
-    Public Async Function Borrar(ByVal IDparent As String, ByVal idArchivo As String) As Task(Of File)
-        ' SubirArchivo.Borrar takes the file first and the folder second, so the arguments are
-        ' passed in the reverse of this method's order.
-        Return Await New SubirArchivo().Borrar(idArchivo, IDparent)
+    Public Function VerificaPrevioBackUp(ByVal diaSemana As String, ByVal IdPadre As String) As String
+        Dim carpetas = New ListaDirectorios().Listar("name='" + diaSemana + "' and '" + IdPadre + "' in parents and trashed=false and mimeType='application/vnd.google-apps.folder'").Result
+        If carpetas.Count = 0 Then Return String.Empty
+        Dim archivos = New ListaDirectorios().Listar("'" + carpetas(0).Id + "' in parents and trashed=false and mimeType!='application/vnd.google-apps.folder'").Result
+        Return If(archivos.Count = 0, String.Empty, archivos(0).Id)
     End Function
     ''' <summary>
     ''' Lista de archivos que contiene un carpeta en especifico
@@ -185,7 +182,7 @@ Public Class GDriveManager
     ''' <param name="archivo"></param>
     ''' <returns></returns>
     Public Async Function Subir(ByVal archivo As String) As Task(Of File)
-        ' An empty folder id is passed through as the only parent.
+        ' An empty folder id uploads to the root.
         Return Await New SubirArchivo().Subir(archivo, "")
 
     End Function

@@ -2,7 +2,7 @@ Imports Google.Apis.Download
 Imports Google.Apis.Drive.v3
 Imports Google.Apis.Drive.v3.Data
 
-Class InformacionArchivo
+Partial Class InformacionArchivo
     ''' <summary>
     ''' Fetches the file's metadata by id, not its content, using the default field set.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports System
 
 Imports System.Web
 
-Friend Class InformacionArchivo
+Partial Friend Class InformacionArchivo
     ''' <summary>
     '''     Llama al servicio que trae la informacion de un archivo
     ''' </summary>

@@ -1,6 +1,6 @@
 Imports Google.Apis.Drive.v3
 Imports Google.Apis.Drive.v3.Data
-Class ListaDirectorios
+Partial Class ListaDirectorios
 
     Public Shared Async Function ListarDirectoriosAsync(queryString As String) As Task(Of List(Of File))
         Dim ds As DriveService = Await ServiceManager.Instancia.GetDriveService()

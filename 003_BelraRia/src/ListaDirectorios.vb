@@ -6,21 +6,12 @@ Imports System.Linq
 
 Imports System.Web
 
-Friend Class ListaDirectorios
+Partial Friend Class ListaDirectorios
     ''' <summary>
     '''     Llama al servicio que trae los archivos o directorios que cumplen el filtro
     ''' </summary>
     ''' <returns></returns>    
     Public Async Function Listar(ByVal q As String) As Task(Of List(Of File))
-        Return Await Task.Run(Function()
-                                  Dim files = ServiceManager.Instancia.GetDriveService
-                                  Dim listRequest = files.Result.Files.List
-                                  listRequest.Q = q
-
-                                  Dim result = listRequest.ExecuteAsync.Result
-
-
-                                  Return result.Files.ToList
-                              End Function)
+        Return Await ListarDirectoriosAsync(q)
     End Function
 End Class

@@ -28,7 +28,7 @@ Public Class ServiceManager
     '''     ya que necesita solicitar el permiso de acceso.
     ''' </remarks>
     Public Shared ReadOnly Property Instancia As New ServiceManager
-    Private Const DirectorioCredenciales As String = "c:\Brivitia\BELLEROServicio\bin\sinergiass.backup\"
+    Private Shared ReadOnly DirectorioCredenciales As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Credenciales")
     Private Sub New()
     End Sub
     ''' <summary>
@@ -36,7 +36,7 @@ Public Class ServiceManager
     ''' no stored token, the broker opens a browser and waits for consent. "user" is the key the
     ''' token is saved under.
     ''' </summary>
-    Friend Async Function GetDriveService() As Task(Of DriveService)
+    Public Async Function GetDriveService() As Task(Of DriveService)
         Dim Credencial As UserCredential
         ' Obtiene la credencial del almacen de archivos
         ' Checar el código 
@@ -52,7 +52,8 @@ Public Class ServiceManager
                     New FileDataStore(savePath, True))
         End Using
         Dim servicio = New DriveService(New BaseClientService.Initializer() With {
-            .HttpClientInitializer = Credencial, .ApplicationName = "BELLEROServicioDrive"
+            .HttpClientInitializer = Credencial, .ApplicationName = "BELLEROServicioDrive",
+            .BaseUri = If(String.IsNullOrWhiteSpace(My.Settings.DriveBaseUri), Nothing, My.Settings.DriveBaseUri)
         })
         Return servicio
     End Function
