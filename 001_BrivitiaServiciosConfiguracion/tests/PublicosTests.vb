@@ -24,6 +24,10 @@ Public Class PublicosTests
     ''' </summary>
     <Fact>
     Public Sub CargaComboDesdeEnum()
+        HiloVentanas.Ejecutar(AddressOf CargaCombo)
+    End Sub
+
+    Private Sub CargaCombo()
         Dim lista = Cargado(False, False)
         Assert.Equal({"Rojo vivo", "Azul", "Amarillo"}, lista.Select(Function(x) x.Value).ToArray())
         Assert.Equal(Colores.Azul, lista(1).Key)
