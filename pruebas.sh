@@ -16,7 +16,8 @@ detener() { kill "${pids[@]}" 2>/dev/null || true; }
 trap detener EXIT
 /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$BUZON" & pids+=($!)
 mono stubs/DriveStub/bin/Debug/net48/DriveStub.exe 8790 > "$trabajo/drive.log" & pids+=($!)
-for puerto in 2525 8790; do
+mono stubs/TdsStub/bin/Debug/net48/TdsStub.exe 14330 "$trabajo/respaldo.db" > "$trabajo/tds.log" & pids+=($!)
+for puerto in 2525 8790 14330; do
   for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$puerto) 2>/dev/null && break; sleep 0.2; done
 done
 xvfb-run -a dotnet test BackEnd.sln --no-build -nologo
