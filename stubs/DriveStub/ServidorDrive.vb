@@ -90,6 +90,7 @@ Module ServidorDrive
             {"name", If(meta("name"), "Untitled").ToString()}, {"mimeType", If(meta("mimeType"), "application/octet-stream").ToString()},
             {"parents", New JArray(padres)}, {"trashed", False}}
         Archivos(nuevo("id").ToString()) = nuevo
+        Console.WriteLine("  guardado {0} '{1}' ({2}) en {3}", nuevo("id"), nuevo("name"), nuevo("mimeType"), String.Join(",", padres))
         Return nuevo
     End Function
 
