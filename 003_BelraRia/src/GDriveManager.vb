@@ -28,12 +28,11 @@ Partial Public Class GDriveManager
     ''' <returns></returns>
     Public Async Function PathHijo(ByVal diaSemana As String, ByVal IdPadre As String) As Task(Of String)
 
-        Dim carpetas As List(Of File) = Await New ListaDirectorios().Listar("name='" + diaSemana + "' and trashed=false and mimeType='application/vnd.google-apps.folder'")
-        ' A folder is created only when the name search finds nothing anywhere in the account.
-        ' When there are matches, only the one whose first parent is IdPadre is taken.
+        Dim carpetas As List(Of File) = Await New ListaDirectorios().Listar("name='" + diaSemana + "' and '" + IdPadre + "' in parents and trashed=false and mimeType='application/vnd.google-apps.folder'")
+        ' A folder is created only when IdPadre has none with that name.
         If Not carpetas Is Nothing AndAlso carpetas.Count > 0 Then
             'hay una, suponemos que solo hay una
-            Return carpetas.FirstOrDefault(Function(x) x.Parents.Count > 0 AndAlso x.Parents(0) = IdPadre).Id
+            Return carpetas(0).Id
         Else
             Return Await crearCarpeta(diaSemana, IdPadre)
         End If

@@ -92,7 +92,7 @@ Public Class GDriveManagerTests
 
     ''' <summary>
     ''' B3: buscarCarpeta encuentra la que existe y crea la que falta; PathHijo crea la carpeta del
-    ''' dia la primera vez y la encuentra la segunda, sin hacerla dos veces.
+    ''' dia bajo el padre la primera vez y la encuentra la segunda, sin hacerla dos veces.
     ''' </summary>
     <Fact>
     Public Async Function CreaOBuscaCarpetas() As Task
@@ -108,6 +108,11 @@ Public Class GDriveManagerTests
         Assert.Equal(idDia, Await gd.PathHijo(dia, padre))
         Assert.Single((Await gd.ListaDirectoriosEntidad(padre)).Where(Function(x) x.Item2 = dia))
         Assert.Equal(Carpeta, (Await gd.InformacionArchivo(idDia)).MimeType)
+        ' El mismo dia bajo otro padre, o bajo la raiz, es otra carpeta.
+        Dim otro = Await gd.crearCarpeta(Unico("Otros"), "root")
+        Assert.NotEqual(idDia, Await gd.PathHijo(dia, otro))
+        Dim enRaiz = Await gd.PathHijo(dia, "root")
+        Assert.Equal(enRaiz, Await gd.PathHijo(dia, "root"))
     End Function
 
     ''' <summary>
