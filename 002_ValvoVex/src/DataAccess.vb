@@ -32,7 +32,7 @@ Public Class DataAccess
 
             ' Decrypted once here, so later changes to db.ConnectionString do not affect this
             ' instance.
-            .ConnectionString = cripto.DecryptString128Bit(db.ConnectionString, "clave")
+            .ConnectionString = cripto.DecryptString128Bit(db.ConnectionString, My.Settings.ClaveConexion)
         End With
 
     End Sub

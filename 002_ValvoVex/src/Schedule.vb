@@ -592,8 +592,8 @@ Public Class Schedule
     End Function
     
     ''' <summary>
-    ''' True when no window starts within the next 1800 seconds, so the caller may idle. From 84600
-    ''' on, 84600 + 1800 = 86400 exceeds maxTime, so it always returns False.
+    ''' True when no window is open now or starts within the next 1800 seconds, so the caller may
+    ''' idle. From 84600 on, 84600 + 1800 = 86400 exceeds maxTime, so it always returns False.
     ''' </summary>
     Public Function InactivateThread() As Boolean
         Dim _actualTime = [actualTime]()
@@ -603,10 +603,9 @@ Public Class Schedule
         End If
         Dim _freq = New FrequenceCollection(Me._sc)
         For Each freq In _freq
-            ' Only a start strictly ahead and within reach keeps the thread active, e.g. now
-            ' 30000, start 30600. Being inside a window already does not, and weekday flags are
-            ' ignored.
-            If toEvaluate > freq.timeFrom And _actualTime < freq.timeFrom Then
+            ' A start strictly ahead and within reach (e.g. now 30000, start 30600), or a window
+            ' open now, keeps the thread active. Weekday flags are ignored.
+            If toEvaluate > freq.timeFrom And (_actualTime < freq.timeFrom Or _actualTime <= freq.timeTo) Then
                 Return False
             End If
         Next
@@ -619,8 +618,10 @@ Public Class Schedule
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function actualTime() As Integer
-        ' Local time in the range 0 to 86399. For example, 08:30:15 gives 30615.
-        Return Convert.ToInt32(New TimeSpan(Now.Hour, Now.Minute, Now.Second).TotalSeconds)
+        ' Local time in the range 0 to 86399. For example, 08:30:15 gives 30615. Now is read once,
+        ' so the three parts come from the same instant.
+        Dim ahora = Now
+        Return Convert.ToInt32(New TimeSpan(ahora.Hour, ahora.Minute, ahora.Second).TotalSeconds)
     End Function
 
     ''' <summary>

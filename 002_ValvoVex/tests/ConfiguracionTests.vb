@@ -87,6 +87,9 @@ Public Class ConfiguracionTests
         Assert.Equal(IO.File.GetLastWriteTime(archivo), af.LastWriteTime)
         Dim dir As New AdicionalFile With {.FullName = IO.Path.GetTempPath().TrimEnd("/"c)}
         Assert.Equal(AdicionalFile.TiposValidos.Directorio, dir.Tipo)
+        ' Una carpeta con otro atributo mas (oculta) sigue siendo carpeta.
+        Dim oculta = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "." & Guid.NewGuid().ToString("N")))
+        Assert.Equal(AdicionalFile.TiposValidos.Directorio, New AdicionalFile With {.FullName = oculta.FullName}.Tipo)
 
         Dim sc As New ServiceConfig
         sc.AditionalFiles.AditionalFiles.Add(af)

@@ -56,13 +56,20 @@ Public Class DataAccessTests
     End Sub
 
     ''' <summary>
-    ''' V6: una cadena que no se puede desencriptar o no sirve da el error generico de DataAccess.
+    ''' V6: una cadena que no se puede desencriptar o no sirve da el error generico de DataAccess;
+    ''' la cadena se desencripta con la clave del setting ClaveConexion, no con una fija.
     ''' </summary>
     <Fact>
     Public Sub CadenaInservibleDaErrorGenerico()
-        For Each cadena In {"Data Source=127.0.0.1,14330", "+k4qSnZtAYaTtPdG+PArdmCYviPI+jKXfJ7qtVmOmbU="}
-            Dim ex = Assert.Throws(Of Exception)(Function() New DataAccess(New ConfigDB With {.ConnectionString = cadena}))
-            Assert.Equal("Ocurrio un error en el acceso a la base de datos.  Por favor, intente otra vez.", ex.Message)
+        Dim encriptada = New ConfigProvider("ServiceConfig.xml").LoadConfiguration().DataBase.ConnectionString
+        For Each cadena In {"Data Source=127.0.0.1,14330", "+k4qSnZtAYaTtPdG+PArdmCYviPI+jKXfJ7qtVmOmbU=", encriptada}
+            If cadena = encriptada Then Global.ValvoVex.My.MySettings.Default("ClaveConexion") = "otra clave"
+            Try
+                Dim ex = Assert.Throws(Of Exception)(Function() New DataAccess(New ConfigDB With {.ConnectionString = cadena}))
+                Assert.Equal("Ocurrio un error en el acceso a la base de datos.  Por favor, intente otra vez.", ex.Message)
+            Finally
+                Global.ValvoVex.My.MySettings.Default("ClaveConexion") = "clave"
+            End Try
         Next
     End Sub
 End Class

@@ -41,7 +41,8 @@ Public Class ScheduleTests
     End Sub
 
     ''' <summary>
-    ''' V3: el hilo puede inactivarse si ninguna ventana empieza en la proxima media hora.
+    ''' V3: el hilo puede inactivarse si ninguna ventana esta abierta ni empieza en la proxima
+    ''' media hora.
     ''' </summary>
     <Fact>
     Public Sub InactivaSinVentanaProxima()
@@ -50,6 +51,8 @@ Public Class ScheduleTests
         Dim pronto = ahora.Add(TimeSpan.FromMinutes(10))
         Dim desde = String.Format("{0}:{1:00}", pronto.Hours, pronto.Minutes)
         Assert.False(New Schedule(Config(desde, "24", 60, True)).InactivateThread())
-        Assert.True(New Schedule(Config("0", "24", 60, True)).InactivateThread())
+        Assert.False(New Schedule(Config("0", "24", 60, True)).InactivateThread())
+        Assert.True(New Schedule(Config("0", "0", 60, True)).InactivateThread())
+        Assert.True(New Schedule(Config("23:59", "24", 60, True)).InactivateThread())
     End Sub
 End Class

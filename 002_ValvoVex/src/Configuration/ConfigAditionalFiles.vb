@@ -82,7 +82,9 @@ Namespace Configuration
         <Xml.Serialization.XmlIgnore()> _
         Public ReadOnly Property Tipo() As TiposValidos
             Get
-                If Me.FileInfo.Attributes = IO.FileAttributes.Directory Then
+                ' Directory is one flag among others (Hidden, ReadOnly...). A missing path reads as
+                ' -1, every flag set, and stays Archivo.
+                If Me.FileInfo.Attributes <> -1 AndAlso Me.FileInfo.Attributes.HasFlag(IO.FileAttributes.Directory) Then
                     Return TiposValidos.Directorio
                 Else
                     Return TiposValidos.Archivo

@@ -43,6 +43,18 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        '''<summary>
+        '''  Clave con la que se desencripta DataBase/ConnectionString de ServiceConfig.xml.
+        '''</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("clave")>  _
+        Public ReadOnly Property ClaveConexion() As String
+            Get
+                Return CType(Me("ClaveConexion"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
