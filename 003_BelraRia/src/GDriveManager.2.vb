@@ -19,8 +19,9 @@ Partial Public Class GDriveManager
     ''' Busca si existe una carpeta en google drive de lo contrario se crea.
     ''' </summary>
     ''' <param name="nombreCarpeta"></param>
+    ''' <param name="idCarpeta">Carpeta padre; sin ella, la raiz</param>
     ''' <returns></returns>
-    Public Async Function buscarCarpeta(nombreCarpeta As String, Optional idCarpeta As String = Nothing) As Task(Of String)
+    Public Async Function buscarCarpeta(nombreCarpeta As String, Optional idCarpeta As String = "root") As Task(Of String)
         Dim var As List(Of Data.File)
         Dim file As Data.File
         Dim idString As String = String.Empty

@@ -32,8 +32,10 @@ Partial Class SubirArchivo
                 AddHandler request.ProgressChanged, AddressOf uploadOnProgressChanged
 
 
-                request.Upload()
-
+                ' Upload reports a failure in its progress instead of throwing; it is thrown here
+                ' so the catches below log it and the caller gets it.
+                Dim progreso = request.Upload()
+                If progreso.Exception IsNot Nothing Then Throw progreso.Exception
 
             Catch ex As TaskCanceledException
                 ' Logged as a probable timeout, framed by separator lines so it stands out.

@@ -91,8 +91,9 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B3: buscarCarpeta encuentra la que existe y crea la que falta; PathHijo crea la carpeta del
-    ''' dia bajo el padre la primera vez y la encuentra la segunda, sin hacerla dos veces.
+    ''' B3: buscarCarpeta encuentra la que existe y crea la que falta, en la raiz si no se da padre;
+    ''' PathHijo crea la carpeta del dia bajo el padre la primera vez y la encuentra la segunda, sin
+    ''' hacerla dos veces.
     ''' </summary>
     <Fact>
     Public Async Function CreaOBuscaCarpetas() As Task
@@ -102,6 +103,10 @@ Public Class GDriveManagerTests
         Dim nueva = Await gd.buscarCarpeta("Nueva", padre)
         Assert.NotEqual(existente, nueva)
         Assert.Equal(nueva, Await gd.buscarCarpeta("Nueva", padre))
+        Dim nombreEnRaiz = Unico("EnRaiz")
+        Dim carpetaEnRaiz = Await gd.buscarCarpeta(nombreEnRaiz)
+        Assert.Contains(Tuple.Create(carpetaEnRaiz, nombreEnRaiz), Await gd.ListaDirectoriosEnRootEntidad())
+        Assert.Equal(carpetaEnRaiz, Await gd.buscarCarpeta(nombreEnRaiz))
 
         Dim dia = Unico("Lunes")
         Dim idDia = Await gd.PathHijo(dia, padre)
@@ -117,7 +122,7 @@ Public Class GDriveManagerTests
 
     ''' <summary>
     ''' B4 y B5: subir a una carpeta y a la raiz (tambien sin extension), y leer la informacion del
-    ''' archivo subido.
+    ''' archivo subido; una subida que falla (la carpeta ya no existe) lanza su error.
     ''' </summary>
     <Fact>
     Public Async Function SubeYLeeInformacion() As Task
@@ -138,6 +143,8 @@ Public Class GDriveManagerTests
         Dim enRaiz = (Await gd.ListFileOfDir("root")).Select(Function(x) x.Id).ToList()
         Assert.Contains(raiz.Id, enRaiz)
         Assert.Contains(raiz2.Id, enRaiz)
+        Await gd.Borrar(padre)
+        Await Assert.ThrowsAnyAsync(Of Exception)(Function() gd.Subir(Temporal("tarde.zip", "x"), padre))
     End Function
 
     ''' <summary>
