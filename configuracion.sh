@@ -5,7 +5,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build BackEnd.sln -nologo -v q >&2
-bin=001_BrivitiaServiciosConfiguracion/src/bin/Debug/net48
+bin=BrivitiaServiciosConfiguracion/src/bin/Debug/net48
 cp -r stubs/Credenciales "$bin/"
 sed -i 's#<value */>#<value>http://127.0.0.1:8790/</value>#' "$bin/BrivitiaServiciosConfiguracion.exe.config"
 mono stubs/DriveStub/bin/Debug/net48/DriveStub.exe 8790 >/dev/null & stub=$!
