@@ -434,16 +434,13 @@ Public Class FrequenceCollection
     ''' Any seconds part is ignored, and non-numeric parts make Integer.Parse throw.
     ''' </summary>
     Public Sub New(ByVal sc As Configuration.ConfigSchedule)
-        Dim séptimoElem = sc.HoraDesde
+        Dim partesHora() = sc.HoraDesde.Split(":"c)
+        Dim desdeint = Integer.Parse(partesHora(0)) * 3600 +
+                       If(partesHora.Length > 1, Integer.Parse(partesHora(1)) * 60, 0)
 
-        Dim séptimoArray() = séptimoElem.Split(":"c)
-        Dim desdeint = Integer.Parse(séptimoArray(0)) * 3600 +
-                       If(séptimoArray.Length > 1, Integer.Parse(séptimoArray(1)) * 60, 0)
-
-        Dim séptimoElemStr = sc.HoraHasta
-        séptimoArray = séptimoElemStr.Split(":"c)
-        Dim hastaint = Integer.Parse(séptimoArray(0)) * 3600 +
-                       If(séptimoArray.Length > 1, Integer.Parse(séptimoArray(1)) * 60, 0)
+        partesHora = sc.HoraHasta.Split(":"c)
+        Dim hastaint = Integer.Parse(partesHora(0)) * 3600 +
+                       If(partesHora.Length > 1, Integer.Parse(partesHora(1)) * 60, 0)
 
         Me._list.Add(New Frequence(Convert.ToInt32(sc.Frecuencia),
                                    desdeint,

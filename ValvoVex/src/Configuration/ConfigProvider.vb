@@ -6,7 +6,7 @@ Namespace Configuration
 
         Public Const NombreArchivoDefault As String = "ServiceConfig.xml"
 
-        Dim _nombreArchivos As String
+        Dim _nombreArchivo As String
 
         Public Sub New()
             Me.New(String.Empty)
@@ -14,12 +14,12 @@ Namespace Configuration
         ''' <summary>
         ''' Crea un objeto capaz de Leer y Escribir un archivo de configuracion
         ''' </summary>
-        ''' <param name="nombreArchivos">Ruta y nombre del archivo de configuracion</param>
-        Public Sub New(ByVal nombreArchivos As String)
+        ''' <param name="nombreArchivo">Ruta y nombre del archivo de configuracion</param>
+        Public Sub New(ByVal nombreArchivo As String)
             ' A blank or Nothing name falls back to ServiceConfig.xml, resolved against the
             ' current working directory.
-            If String.IsNullOrWhiteSpace(nombreArchivos) Then nombreArchivos = NombreArchivoDefault
-            _nombreArchivos = nombreArchivos
+            If String.IsNullOrWhiteSpace(nombreArchivo) Then nombreArchivo = NombreArchivoDefault
+            _nombreArchivo = nombreArchivo
         End Sub
 
         Public Function LoadConfiguration() As ServiceConfig
@@ -27,7 +27,7 @@ Namespace Configuration
             My.Application.Log.WriteEntry(String.Format("Directorio HOME: {0}", Environment.GetEnvironmentVariable("HOME")), TraceEventType.Verbose)
 
             Dim sConfig As New XmlSerializer(GetType(ServiceConfig))
-            Dim fiFile As New IO.FileInfo(_nombreArchivos)
+            Dim fiFile As New IO.FileInfo(_nombreArchivo)
             Dim oConfig As ServiceConfig = Nothing
 
             My.Application.Log.WriteEntry(String.Format("Archivo a Cargar: {0}", fiFile.FullName), TraceEventType.Verbose)
@@ -51,7 +51,7 @@ Namespace Configuration
 
         Public Sub SaveConfiguration(ByVal config As ServiceConfig)
             Dim sConfig As New XmlSerializer(GetType(ServiceConfig))
-            Dim fiFile As New IO.FileInfo(_nombreArchivos)
+            Dim fiFile As New IO.FileInfo(_nombreArchivo)
 
             ' OpenWrite does not truncate. Deleting first stops a shorter XML from leaving bytes
             ' of the old file at its end. Delete does nothing when the file is absent.
