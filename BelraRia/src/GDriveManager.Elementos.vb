@@ -22,21 +22,21 @@ Partial Public Class GDriveManager
     ''' <param name="idCarpeta">Carpeta padre; sin ella, la raiz</param>
     ''' <returns></returns>
     Public Async Function buscarCarpeta(nombreCarpeta As String, Optional idCarpeta As String = "root") As Task(Of String)
-        Dim var As List(Of Data.File)
+        Dim carpetas As List(Of Data.File)
         Dim file As Data.File
         Dim idString As String = String.Empty
 
 
         ' The query returns only folders directly under idCarpeta. The name is matched locally
         ' below, so folders deeper in the tree are never found.
-        var = Await New ListaDirectorios().Listar($"mimeType='application/vnd.google-apps.folder' AND '{idCarpeta}' in parents")
+        carpetas = Await New ListaDirectorios().Listar($"mimeType='application/vnd.google-apps.folder' AND '{idCarpeta}' in parents")
 
-        Select Case var.Count
+        Select Case carpetas.Count
             Case 0 'No existe la carpeta lo cual debo crearla
                 ' The new folder gets nombreCarpeta untrimmed, exactly as passed in.
                 idString = Await Me.crearCarpeta(nombreCarpeta, idCarpeta)
             Case Else
-                For Each file In var
+                For Each file In carpetas
                     ' Both sides are trimmed, so names that differ only in leading or trailing
                     ' spaces count as the same folder. With duplicate names, the first one
                     ' listed wins.
@@ -54,11 +54,11 @@ Partial Public Class GDriveManager
     ''' <summary>
     '''Borra un archivo o una carpeta de google drive
     ''' </summary>
-    ''' <param name="filnID"></param>
+    ''' <param name="fileID"></param>
     ''' <param name="directorioID"></param>
     ''' <returns></returns>
-    Public Async Function Borrar(filnID As String, Optional directorioID As String = Nothing) As Task(Of Data.File)
-        Return Await New SubirArchivo().Borrar(filnID, directorioID)
+    Public Async Function Borrar(fileID As String, Optional directorioID As String = Nothing) As Task(Of Data.File)
+        Return Await New SubirArchivo().Borrar(fileID, directorioID)
     End Function
 
     ''' <summary>
@@ -76,19 +76,19 @@ Partial Public Class GDriveManager
     ''' <summary>
     ''' Obtiene la informacion de un archivo en google drive
     ''' </summary>
-    ''' <param name="fileidGDive"></param>
+    ''' <param name="fileidGDrive"></param>
     ''' <returns></returns>
-    Public Async Function GetInformacionArchivo(fileidGDive As String) As Task(Of Data.File)
-        Return Await New InformacionArchivo().GetInformacion(fileidGDive)
+    Public Async Function GetInformacionArchivo(fileidGDrive As String) As Task(Of Data.File)
+        Return Await New InformacionArchivo().GetInformacion(fileidGDrive)
     End Function
 
     ''' <summary>
     ''' Obtiene la informacion del archivo en Google Drive, lo convierte a una iformacion BD
     ''' </summary>
-    ''' <param name="fileidGDive"></param>
+    ''' <param name="fileidGDrive"></param>
     ''' <returns></returns>
-    Public Async Function GetInformacionArchivoGDToBD(fileidGDive As String) As Task(Of Tuple(Of String, String))
-        Return Me.ConvertToEntidad(Await New InformacionArchivo().GetInformacion(fileidGDive))
+    Public Async Function GetInformacionArchivoGDToBD(fileidGDrive As String) As Task(Of Tuple(Of String, String))
+        Return Me.ConvertToEntidad(Await New InformacionArchivo().GetInformacion(fileidGDrive))
     End Function
 
     ''' <summary>
@@ -150,10 +150,10 @@ Partial Public Class GDriveManager
     ''' Sube un archivo a una direcotrio especifico en google drive.
     ''' </summary>
     ''' <param name="nombreArchivo"></param>
-    ''' <param name="rutaArchivo"></param>
+    ''' <param name="idDirectorio"></param>
     ''' <returns></returns>
-    Public Async Function SubirArchivo(nombreArchivo As String, rutaArchivo As String) As Task(Of Data.File)
-        Return Await New SubirArchivo().Subir(nombreArchivo, rutaArchivo)
+    Public Async Function SubirArchivo(nombreArchivo As String, idDirectorio As String) As Task(Of Data.File)
+        Return Await New SubirArchivo().Subir(nombreArchivo, idDirectorio)
     End Function
 
     ''' <summary>

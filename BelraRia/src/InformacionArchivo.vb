@@ -15,9 +15,8 @@ Partial Friend Class InformacionArchivo
         ' AggregateException wrapping the Drive error, not the Drive exception itself.
         Return Await Task.Run(Function()
                                   Try
-                                      Dim files = ServiceManager.Instancia.GetDriveService
-                                      Dim es = files.Result
-                                      Return es.Files.Get(idArchivo).ExecuteAsync.Result
+                                      Dim servicio = ServiceManager.Instancia.GetDriveService.Result
+                                      Return servicio.Files.Get(idArchivo).ExecuteAsync.Result
                                   Catch ex As Exception
                                       Throw ex
                                   End Try
