@@ -17,7 +17,7 @@ Public Class ServiceManager
     ''' <summary>
     '''     Construye el servicio de Google Drive, la primera ejecución
     '''     se abre un explorador y nos pide permiso de acceso.
-    '''     Requiere del archivo "client_secrets.json193586" el cual nos genera
+    '''     Requiere del archivo "client_secrets.json" el cual nos genera
     '''     google APIs.
     ''' </summary>
     ''' <see href="https://console.developers.google.com/project">
