@@ -9,9 +9,6 @@ Partial Class InformacionArchivo
     Public Shared Async Function ObtenerArchivoAsync(fileId As String) As Task(Of File)
         Dim ds As DriveService = Await ServiceManager.Instancia.GetDriveService()
 
-        Dim getRequest = ds.Files.Get(fileId)
-        Dim archivo As File = getRequest.Execute()
-
-        Return archivo
+        Return ds.Files.Get(fileId).Execute()
     End Function
 End Class

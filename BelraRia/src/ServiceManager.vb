@@ -41,8 +41,7 @@ Public Class ServiceManager
         ' Obtiene la credencial del almacen de archivos
         ' Checar el código 
         ' https://github.com/google/google-api-dotnet-client/blob/master/Tools/GeneratorCodeSample/Auth.cs
-        Dim S = My.Resources.client_secrets
-        Using memS As New MemoryStream(S)
+        Using memS As New MemoryStream(My.Resources.client_secrets)
             Dim savePath = Path.Combine(DirectorioCredenciales, "Drive.API.Auth.Store")
             ' Passing True makes FileDataStore treat savePath as a full path rather than a folder
             ' under the user's application data.
@@ -51,11 +50,10 @@ Public Class ServiceManager
                     "user", CancellationToken.None,
                     New FileDataStore(savePath, True))
         End Using
-        Dim servicio = New DriveService(New BaseClientService.Initializer() With {
+        Return New DriveService(New BaseClientService.Initializer() With {
             .HttpClientInitializer = Credencial, .ApplicationName = "BELLEROServicioDrive",
             .BaseUri = If(String.IsNullOrWhiteSpace(My.Settings.DriveBaseUri), Nothing, My.Settings.DriveBaseUri)
         })
-        Return servicio
     End Function
     ''' <summary>
     ''' Borra los datos de autorizacion

@@ -22,9 +22,8 @@ Partial Class SubirArchivo
             fileMetadata.Parents = New List(Of String) From {DirectorioPadre}
         End If
 
-        Dim arch = infoFichero.FullName
         Dim request As FilesResource.CreateMediaUpload
-        Using stream As New IO.FileStream(arch, IO.FileMode.Open)
+        Using stream As New IO.FileStream(infoFichero.FullName, IO.FileMode.Open)
             ' The MIME type is guessed from the file extension.
             request = ds.Files.Create(fileMetadata, stream, MimeMapping.GetMimeMapping(ficheroPath))
             request.Fields = "id"
@@ -54,9 +53,7 @@ Partial Class SubirArchivo
             End Try
         End Using
         ' Read after the stream is closed; it holds only the id because of Fields.
-        Dim archivo As File = request.ResponseBody
-
-        Return archivo
+        Return request.ResponseBody
     End Function
 
 
@@ -64,7 +61,6 @@ Partial Class SubirArchivo
     ''' Deletes the file permanently, skipping the trash.
     ''' </summary>
     Public Shared Async Function BorrarArchivoAsync(fileId As String) As Task(Of File)
-        Dim infoFichero As New IO.FileInfo(fileId)
         Dim ds As DriveService = Await ServiceManager.Instancia.GetDriveService()
 
         Dim delete As FilesResource.DeleteRequest = ds.Files.Delete(fileId)

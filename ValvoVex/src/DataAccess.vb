@@ -115,14 +115,12 @@ Public Class DataAccess
                 ClosedConnection = True
                 Me.myConnection.Open()
             End If
-            Dim myadapter As System.Data.Common.DbDataAdapter = Me.myProvider.CreateDataAdapter
             Me.myCommand = Me.myProvider.CreateCommand
 
             With Me.myCommand
                 .CommandTimeout = _timeout
 
             End With
-            Dim ds As New DataSet()
             Me.myCommand.Connection = Me.myConnection
             'si estoy en transaccion
             If Not Me.myTransaction Is Nothing Then
