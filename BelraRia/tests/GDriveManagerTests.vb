@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' B1-B7 contra el stand-in de Drive que levanta pruebas.sh, con la sesion guardada de stubs/.
+''' GDriveManager contra el stand-in de Drive que levanta pruebas.sh, con la sesion guardada de stubs/.
 ''' </summary>
 Public Class GDriveManagerTests
     Private Const Carpeta As String = "application/vnd.google-apps.folder"
@@ -25,7 +25,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B1: el servicio apunta al stand-in; EliminarCredenciales borra la sesion guardada y la
+    ''' El servicio apunta al stand-in; EliminarCredenciales borra la sesion guardada y la
     ''' siguiente llamada vuelve a leerla del almacen.
     ''' </summary>
     <Fact>
@@ -43,7 +43,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B2: cada listado devuelve lo que su consulta pide.
+    ''' Cada listado devuelve lo que su consulta pide.
     ''' </summary>
     <Fact>
     Public Async Function ListadosSegunSuConsulta() As Task
@@ -77,7 +77,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B2: el listado sigue todas las paginas (Drive da 100 por pagina).
+    ''' El listado sigue todas las paginas (Drive da 100 por pagina).
     ''' </summary>
     <Fact>
     Public Async Function ListadoRecorreTodasLasPaginas() As Task
@@ -91,7 +91,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B3: buscarCarpeta encuentra la que existe y crea la que falta, en la raiz si no se da padre;
+    ''' buscarCarpeta encuentra la que existe y crea la que falta, en la raiz si no se da padre;
     ''' PathHijo crea la carpeta del dia bajo el padre la primera vez y la encuentra la segunda, sin
     ''' hacerla dos veces.
     ''' </summary>
@@ -121,7 +121,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B4 y B5: subir a una carpeta y a la raiz (tambien sin extension), y leer la informacion del
+    ''' Subir a una carpeta y a la raiz (tambien sin extension), y leer la informacion del
     ''' archivo subido; una subida que falla (la carpeta ya no existe) lanza su error.
     ''' </summary>
     <Fact>
@@ -148,7 +148,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B6: el archivo borrado ya no esta.
+    ''' El archivo borrado ya no esta.
     ''' </summary>
     <Fact>
     Public Async Function BorraArchivo() As Task
@@ -160,7 +160,7 @@ Public Class GDriveManagerTests
     End Function
 
     ''' <summary>
-    ''' B7: vacio sin carpeta del dia o sin archivo en ella; el ID del respaldo cuando lo hay. No
+    ''' Vacio sin carpeta del dia o sin archivo en ella; el ID del respaldo cuando lo hay. No
     ''' crea la carpeta.
     ''' </summary>
     <Fact>

@@ -19,7 +19,7 @@ Public Class PublicosTests
     End Function
 
     ''' <summary>
-    ''' C1: cada miembro con su descripcion o su nombre, sin los Browsable(False); ordenar por
+    ''' Cada miembro con su descripcion o su nombre, sin los Browsable(False); ordenar por
     ''' nombre; valueAsString da el nombre como valor.
     ''' </summary>
     <Fact>

@@ -2,7 +2,7 @@ Imports Xunit
 Imports BelraRia
 
 ''' <summary>
-''' C2 bajo xvfb-run contra el stand-in de Drive que levanta pruebas.sh.
+''' SeleccionaCarpetaGoogleDrive bajo xvfb-run contra el stand-in de Drive que levanta pruebas.sh.
 ''' </summary>
 Public Class SeleccionaCarpetaGoogleDriveTests
     Private Shared Function Nombres(grid As DataGridView) As List(Of String)
@@ -10,7 +10,7 @@ Public Class SeleccionaCarpetaGoogleDriveTests
     End Function
 
     ''' <summary>
-    ''' C2: lista por nombre las carpetas de "Sinergia Backup", crea una con "Nueva Carpeta" (un
+    ''' Lista por nombre las carpetas de "Sinergia Backup", crea una con "Nueva Carpeta" (un
     ''' nombre en blanco no hace nada) y Aceptar da el ID de la fila elegida.
     ''' </summary>
     <Fact>

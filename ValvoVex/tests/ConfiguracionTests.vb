@@ -5,7 +5,7 @@ Imports ValvoVex.Configuration
 
 Public Class ConfiguracionTests
     ''' <summary>
-    ''' V1: carga el archivo; las bases en blanco se descartan; las secciones son las de la instancia.
+    ''' Carga el archivo; las bases en blanco se descartan; las secciones son las de la instancia.
     ''' </summary>
     <Fact>
     Public Sub CargaArchivoYDescartaBasesEnBlanco()
@@ -22,7 +22,7 @@ Public Class ConfiguracionTests
     End Sub
 
     ''' <summary>
-    ''' V1 y V4: un archivo que falta o que no se puede leer da la configuracion por omision y un
+    ''' Un archivo que falta o que no se puede leer da la configuracion por omision y un
     ''' aviso en el log; MensajeMailConLog escribe cada linea en el log. Van en una prueba porque
     ''' el log de Mono abre su archivo una vez por hilo.
     ''' </summary>
@@ -49,7 +49,7 @@ Public Class ConfiguracionTests
     End Sub
 
     ''' <summary>
-    ''' V2: lo guardado se vuelve a cargar igual, y un archivo mas corto no deja restos del anterior.
+    ''' Lo guardado se vuelve a cargar igual, y un archivo mas corto no deja restos del anterior.
     ''' </summary>
     <Fact>
     Public Sub GuardaYCargaLoMismo()
@@ -75,7 +75,7 @@ Public Class ConfiguracionTests
     End Sub
 
     ''' <summary>
-    ''' V7: tipo, fecha y tamano salen del archivo; el XML guarda solo FullName.
+    ''' Tipo, fecha y tamano salen del archivo; el XML guarda solo FullName.
     ''' </summary>
     <Fact>
     Public Sub ArchivoAdicionalDescribeElArchivo()

@@ -2,7 +2,7 @@ Imports Xunit
 
 Public Class CriptografiaTests
     ''' <summary>
-    ''' V8: un valor hecho con la linea de openssl del README (clave "clave").
+    ''' Un valor hecho con la linea de openssl del README (clave "clave").
     ''' </summary>
     <Fact>
     Public Sub DesencriptaValorDeOpenssl()

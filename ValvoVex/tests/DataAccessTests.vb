@@ -2,7 +2,7 @@ Imports Xunit
 Imports ValvoVex.Configuration
 
 ''' <summary>
-''' V6 contra el stand-in de SQL Server que levanta pruebas.sh, con la cadena de conexion
+''' DataAccess contra el stand-in de SQL Server que levanta pruebas.sh, con la cadena de conexion
 ''' encriptada de ServiceConfig.xml.
 ''' </summary>
 Public Class DataAccessTests
@@ -17,7 +17,7 @@ Public Class DataAccessTests
     End Function
 
     ''' <summary>
-    ''' V6: Execute escribe y GetDataTable lee lo escrito; un error de SQL llega como SqlException.
+    ''' Execute escribe y GetDataTable lee lo escrito; un error de SQL llega como SqlException.
     ''' </summary>
     <Fact>
     Public Sub EscribeYLee()
@@ -35,7 +35,7 @@ Public Class DataAccessTests
     End Sub
 
     ''' <summary>
-    ''' V6: lo confirmado queda y lo revertido no; Execute no cierra la conexion que abrio
+    ''' Lo confirmado queda y lo revertido no; Execute no cierra la conexion que abrio
     ''' OpenConection.
     ''' </summary>
     <Fact>
@@ -56,7 +56,7 @@ Public Class DataAccessTests
     End Sub
 
     ''' <summary>
-    ''' V6: una cadena que no se puede desencriptar o no sirve da el error generico de DataAccess;
+    ''' Una cadena que no se puede desencriptar o no sirve da el error generico de DataAccess;
     ''' la cadena se desencripta con la clave del setting ClaveConexion, no con una fija.
     ''' </summary>
     <Fact>

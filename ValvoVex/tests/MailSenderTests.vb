@@ -3,7 +3,7 @@ Imports ValvoVex.Configuration
 Imports ValvoVex.Mails
 
 ''' <summary>
-''' V5 contra el servidor SMTP de aiosmtpd que levanta pruebas.sh; lo recibido queda en el
+''' MailSender contra el servidor SMTP de aiosmtpd que levanta pruebas.sh; lo recibido queda en el
 ''' Maildir de la variable BUZON.
 ''' </summary>
 Public Class MailSenderTests
@@ -20,7 +20,7 @@ Public Class MailSenderTests
     End Function
 
     ''' <summary>
-    ''' V5: el informe con error y el solo informativo: prefijo del asunto, fecha y cuerpo al nivel.
+    ''' El informe con error y el solo informativo: prefijo del asunto, fecha y cuerpo al nivel.
     ''' </summary>
     <Fact>
     Public Sub EnviaInformeConPrefijoYFecha()
@@ -47,7 +47,7 @@ Public Class MailSenderTests
     End Sub
 
     ''' <summary>
-    ''' V5: con adjunto, y con la clave guardada en claro en lugar de encriptada.
+    ''' Con adjunto, y con la clave guardada en claro en lugar de encriptada.
     ''' </summary>
     <Fact>
     Public Sub EnviaConAdjuntoYClaveEnClaro()
@@ -63,7 +63,7 @@ Public Class MailSenderTests
     End Sub
 
     ''' <summary>
-    ''' V5: sin servidor configurado no se envia nada y no falla.
+    ''' Sin servidor configurado no se envia nada y no falla.
     ''' </summary>
     <Fact>
     Public Sub SinServidorNoEnvia()

@@ -3,7 +3,7 @@ Imports ValvoVex.Mails
 
 Public Class MensajeMailTests
     ''' <summary>
-    ''' V4: las banderas siguen al tipo de cada linea, y el texto se filtra por nivel en los dos
+    ''' Las banderas siguen al tipo de cada linea, y el texto se filtra por nivel en los dos
     ''' convertidores.
     ''' </summary>
     <Fact>

@@ -14,7 +14,7 @@ Public Class ScheduleTests
     End Function
 
     ''' <summary>
-    ''' V3: dentro de la ventana y en un dia marcado corre la primera vez, y no otra vez antes de
+    ''' Dentro de la ventana y en un dia marcado corre la primera vez, y no otra vez antes de
     ''' cumplirse la frecuencia.
     ''' </summary>
     <Fact>
@@ -28,7 +28,7 @@ Public Class ScheduleTests
     End Sub
 
     ''' <summary>
-    ''' V3: el dia sin marcar o la hora fuera de la ventana no ejecutan.
+    ''' El dia sin marcar o la hora fuera de la ventana no ejecutan.
     ''' </summary>
     <Fact>
     Public Sub NoEjecutaFueraDeDiaOVentana()
@@ -41,7 +41,7 @@ Public Class ScheduleTests
     End Sub
 
     ''' <summary>
-    ''' V3: el hilo puede inactivarse si ninguna ventana esta abierta ni empieza en la proxima
+    ''' El hilo puede inactivarse si ninguna ventana esta abierta ni empieza en la proxima
     ''' media hora.
     ''' </summary>
     <Fact>
